@@ -60,6 +60,10 @@ Partial Public Class Connect
     Private WithEvents btnExcelAbout As Microsoft.Office.Core.CommandBarButton
 
 
+    Private moDLOutlook As DocTopiaFunctions.DoctopiaOutlook
+    Private moDLWord As DocTopiaFunctions.DoctopiaWord
+    Private moDLExcel As DocTopiaFunctions.DocTopiaExcel
+
     ' A reference to the instance of the Add-in
     Private addInInstance As Object
 
