@@ -16,6 +16,7 @@ Module OfficeHost
         Select Case args(0)
             Case "Outlook"
                 Dim outlook As New Microsoft.Office.Interop.Outlook.Application
+                outlook.Explorers.Count = 1
                 app = outlook : bars = outlook.ActiveExplorer.CommandBars : windows = outlook.Explorers
             Case "Word"
                 Dim word As New Microsoft.Office.Interop.Word.Application
@@ -57,6 +58,8 @@ Module OfficeHost
 
         addin.OnBeginShutdown(custom)
         addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, custom)
+        ' An Outlook bar closes with its window.
+        If TypeOf app Is Microsoft.Office.Interop.Outlook.Application AndAlso windows.Count = 0 Then bars = Nothing
         Console.WriteLine("DocTopiaWD bar after unload: " & If(bars IsNot Nothing AndAlso bars.Item("DocTopiaWD") IsNot Nothing, "still there", "gone"))
     End Sub
 End Module

@@ -182,10 +182,12 @@ Partial Public Class Connect
 
         If Not moOutlookApp Is Nothing Then
             ' Outlook bars belong to the active explorer window, not to the application as in Word
-            ' and Excel.
-            commandBars = moOutlookApp.ActiveExplorer.CommandBars
-            If Not commandBars.Item("DocTopiaWD") Is Nothing Then
-                commandBars.Item("DocTopiaWD").Delete()
+            ' and Excel; once the last window has closed there is none, and its bar went with it.
+            If Not moOutlookApp.ActiveExplorer Is Nothing Then
+                commandBars = moOutlookApp.ActiveExplorer.CommandBars
+                If Not commandBars.Item("DocTopiaWD") Is Nothing Then
+                    commandBars.Item("DocTopiaWD").Delete()
+                End If
             End If
 
             moDLOutlook = Nothing

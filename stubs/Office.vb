@@ -102,7 +102,14 @@ End Namespace
 Namespace Microsoft.Office.Interop.Outlook
     Public Class Application
         Public ReadOnly Property Explorers As New Explorers
-        Public ReadOnly Property ActiveExplorer As New Explorer
+        Private ReadOnly mExplorer As New Explorer
+
+        ' As in Outlook, there is no active explorer once the last window has closed.
+        Public ReadOnly Property ActiveExplorer As Explorer
+            Get
+                Return If(Explorers.Count = 0, Nothing, mExplorer)
+            End Get
+        End Property
     End Class
 
     Public Class Explorers

@@ -114,6 +114,16 @@ Public Class ConnectTests
         Assert.Null(Bar(app))
     End Sub
 
+    ' Outlook unloads the add-in after its last window, and the bar with it, has closed.
+    <Fact>
+    Public Sub OutlookUnloadsAfterItsLastWindowClosed()
+        Dim app As Object = NewHost("Outlook")
+        Dim addin = Load(app)
+        Windows(app).Count = 0
+
+        addin.OnDisconnection(Extensibility.ext_DisconnectMode.ext_dm_HostShutdown, mCustom)
+    End Sub
+
     ' Closing the last window, document or workbook with the runtime marked active ends the runtime.
     <Theory>
     <InlineData("Outlook", 0, "DoctopiaOutlook.CloseAddin()|CClasseWDL.TermVM()")>
