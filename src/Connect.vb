@@ -225,13 +225,9 @@ Partial Public Class Connect
     ''' builds that host's DocTopiaFunctions object and toolbar.
     ''' </summary>
     Public Sub OnConnection(ByVal application As Object, ByVal connectMode As Extensibility.ext_ConnectMode, ByVal addInInst As Object, ByRef custom As Array) Implements Extensibility.IDTExtensibility2.OnConnection
-        Dim IsWLOfficeActive As Integer
-
-
-        IsWLOfficeActive = IsWLActive()
         ' A marker already holding "NOfficeAddin2003" for this process id is removed at load, so
         ' only a later button click marks the runtime as active.
-        If (IsWLOfficeActive = 1) Then
+        If IsWLActive() = 1 Then
             SetWLInActive()
         End If
 
@@ -652,8 +648,7 @@ Partial Public Class Connect
     Public Sub SetWLActive()
         If Me.IsWLActive = 0 Then
             Try
-                Dim p As Process = Process.GetCurrentProcess()
-                Dim pid As Integer = p.Id
+                Dim pid As Integer = Process.GetCurrentProcess().Id
 
                 ' GetTempPath ends with a backslash. For process id 4312 the file is
                 ' %TEMP%\WLOffice4312.txt, holding "NOfficeAddin2003".
@@ -666,8 +661,7 @@ Partial Public Class Connect
     End Sub
     Public Sub SetWLInActive()
         Try
-            Dim p As Process = Process.GetCurrentProcess()
-            Dim pid As Integer = p.Id
+            Dim pid As Integer = Process.GetCurrentProcess().Id
 
             System.IO.File.Delete(Path.GetTempPath + "WLOffice" + pid.ToString + ".txt")
         Catch ex As System.Exception
@@ -682,11 +676,9 @@ Partial Public Class Connect
     ''' </summary>
     Public Function IsWLActive() As Integer
 
-        Dim p As Process
         Dim pid As Integer
         Try
-            p = Process.GetCurrentProcess()
-            pid = p.Id
+            pid = Process.GetCurrentProcess().Id
 
         Catch ex As System.Exception
             Return 0
@@ -720,7 +712,6 @@ Partial Public Class Connect
     ''' </summary>
     Public Sub SetAddinLocation()
 
-        Dim urlObj As Uri
         Dim sPath As String
         Dim iPos As Integer
         Dim sAddIn As String
@@ -744,9 +735,7 @@ Partial Public Class Connect
                 sAddIn = sAddIn.Substring(0, sAddIn.IndexOf(","))
 
             End If
-            urlObj = New Uri(System.Reflection.Assembly.GetExecutingAssembly().CodeBase)
-
-            sPath = urlObj.LocalPath
+            sPath = New Uri(System.Reflection.Assembly.GetExecutingAssembly().CodeBase).LocalPath
 
             ' Cutting at the last backslash leaves the folder, so C:\Addin\NOfficeAddin2003.dll
             ' gives C:\Addin.
