@@ -714,27 +714,10 @@ Partial Public Class Connect
 
         Dim sPath As String
         Dim iPos As Integer
-        Dim sAddIn As String
 
         sPath = ""
 
-        sAddIn = ""
         Try
-            sAddIn = System.Reflection.Assembly.GetExecutingAssembly().GetName.ToString()
-
-
-            If String.IsNullOrEmpty(sAddIn) Then
-
-                sAddIn = ""
-
-            End If
-            ' Keeps only the simple name. "NOfficeAddin2003, Version=…, Culture=…" becomes
-            ' "NOfficeAddin2003".
-            If sAddIn.IndexOf(",") >= 0 Then
-
-                sAddIn = sAddIn.Substring(0, sAddIn.IndexOf(","))
-
-            End If
             sPath = New Uri(System.Reflection.Assembly.GetExecutingAssembly().CodeBase).LocalPath
 
             ' Cutting at the last backslash leaves the folder, so C:\Addin\NOfficeAddin2003.dll
