@@ -245,29 +245,17 @@ Partial Public Class Connect
 
         End Try
 
-        If Not (moOutlookApp Is Nothing) Then
-
-        End If
-
         Try
             moWordApp = TryCast(application, Microsoft.Office.Interop.Word.Application)
         Catch ex As System.Exception
 
         End Try
 
-        If Not (moWordApp Is Nothing) Then
-
-        End If
-
         Try
             moExcelApp = TryCast(application, Microsoft.Office.Interop.Excel.Application)
         Catch ex As System.Exception
 
         End Try
-
-        If Not (moExcelApp Is Nothing) Then
-
-        End If
 
         ' An unknown host gets no bar and no DocTopiaFunctions object. Every click handler and
         ' shutdown branch then sees Nothing and does nothing.
